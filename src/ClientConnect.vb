@@ -29,12 +29,14 @@ Public Class ClientConnect
         Do
             Try
                 Dim rbuf(ConSock.ReceiveBufferSize) As Byte
-                ns.Read(rbuf, 0, ConSock.ReceiveBufferSize)
-                If InStr(1, Encoding.Unicode.GetString(rbuf), "sysmess : svr shutdown") <> 0 Then
-                    objForm.TextBox1.Text = objForm.TextBox1.Text & "サーバーから切断されました"
+                Dim iLen As Integer = ns.Read(rbuf, 0, ConSock.ReceiveBufferSize)
+                If iLen = 0 Then
+                    Exit Do
+                ElseIf InStr(1, Encoding.Unicode.GetString(rbuf, 0, iLen), "sysmess : svr shutdown") <> 0 Then
+                    objForm.BeginInvoke(New Action(Of String)(AddressOf AddText), "サーバーから切断されました")
                     Exit Do
                 Else
-                    objForm.TextBox1.Text = objForm.TextBox1.Text & Encoding.Unicode.GetString(rbuf)
+                    objForm.BeginInvoke(New Action(Of String)(AddressOf AddText), Encoding.Unicode.GetString(rbuf, 0, iLen))
                 End If
             Catch
                 Exit Do
@@ -43,5 +45,10 @@ Public Class ClientConnect
 
         ns.Close()
         ConSock.Close()
+    End Sub
+
+    'TextBox1 に文字列を追加する(フォームのスレッドで呼ばれる)
+    Private Sub AddText(ByVal s As String)
+        objForm.TextBox1.Text = objForm.TextBox1.Text & s
     End Sub
 End Class

@@ -14,6 +14,7 @@ Public Class Form1Tests
 
     '待受中のコピー svr と、それに接続したコピー cli を開く
     Private Sub OpenPair(ByRef svr As Form1, ByRef cli As Form1)
+        Control.CheckForIllegalCrossThreadCalls = True
         svr = New Form1
         cli = New Form1
         svr.Show()
@@ -73,6 +74,28 @@ Public Class Form1Tests
             svr.Close()
             Assert.EndsWith("サーバーから切断されました", Ask(cli, "", "サーバーから切断されました"))
         Finally
+            cli.Close()
+        End Try
+    End Sub
+
+    <Fact()> Public Sub サーバーが黙って切断すると受信を終える()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        Dim cli As New Form1
+        Dim c As New ClientConnect(cli)
+        Dim limit As Date = Now.AddSeconds(10)
+        l.Start()
+        cli.Show()
+        Try
+            c.Connect("127.0.0.1", CType(l.LocalEndpoint, IPEndPoint).Port)
+            c.CAStart()
+            l.AcceptTcpClient().Close()
+            Do Until Not c.ConSock.Connected Or Now > limit
+                Application.DoEvents()
+                Thread.Sleep(50)
+            Loop
+            Assert.False(c.ConSock.Connected)
+        Finally
+            l.Stop()
             cli.Close()
         End Try
     End Sub

@@ -27,7 +27,9 @@ Public Class ClientAccess
         Do
             Try
                 Dim rbuf(CliSock.ReceiveBufferSize) As Byte
-                nStream.Read(rbuf, 0, CliSock.ReceiveBufferSize)
+                If nStream.Read(rbuf, 0, CliSock.ReceiveBufferSize) = 0 Then
+                    Exit Do
+                End If
 
                 If objForm.Continue = False Then
                     Exit Do
@@ -155,7 +157,7 @@ Public Class ClientAccess
 
         OldKey = 0
 
-        strDataList = "---" & objForm.txtUser.Text & "からの応答---------" & vbCrLf
+        strDataList = "---" & objForm.Invoke(New Func(Of String)(AddressOf GetUser)) & "からの応答---------" & vbCrLf
         strDataList = strDataList & "得意先「" & UserName & "」の購入履歴" & vbCrLf
         For i = 0 To JoinDt3.Rows.Count - 1
             If OldKey <> JoinDt3.Rows(i).Item("受注コード") Then
@@ -170,4 +172,9 @@ Public Class ClientAccess
         Next
         strDataList = strDataList & vbCrLf
     End Sub
+
+    'txtUser の内容を返す(フォームのスレッドで呼ばれる)
+    Private Function GetUser() As String
+        Return objForm.txtUser.Text
+    End Function
 End Class

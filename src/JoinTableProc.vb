@@ -49,15 +49,13 @@ Module JoinTableProc
       Dim _lastRow As DataRow
       Dim _ret As DataTable
       Dim _ucol As Integer
-      Dim temp As Integer
-      Dim temp2 As Integer
+      Dim _idx As Integer
+      Dim _rcnt As Integer
       Dim _rdv As DataView
-      Dim _dv2 As DataView
       Dim k As Integer
 
       If Trim(_cond) <> "" Or Trim(_sort) <> "" Then
-          _dv2 = New DataView(_orgtable, _cond, _sort, DataViewRowState.CurrentRows)
-          _dv = _dv2
+          _dv = New DataView(_orgtable, _cond, _sort, DataViewRowState.CurrentRows)
       Else
           _dv = _orgtable.DefaultView()
       End If
@@ -90,25 +88,24 @@ Module JoinTableProc
           _ErrStatus = 1
       End Try
 
-      For temp = 0 To (_cnt - 1)
+      For _idx = 0 To (_cnt - 1)
           _ucol = 0
-          temp2 = 0
+          _rcnt = 0
           If _ErrStatus = 0 Then
-              _dr = _joinTable.Rows.Find(_dv.Item(temp)(_keyField))
+              _dr = _joinTable.Rows.Find(_dv.Item(_idx)(_keyField))
           Else
               If Trim(_rcond) <> "" And Left(_rcond, 5) <> " AND " Then _rcond = " AND " & _rcond
-              _rdv = New DataView(_joinTable, _rkeyField & " = '" & _dv.Item(temp)(_keyField) & "'" & _rcond, _rsort, DataViewRowState.CurrentRows)
-              _dv2 = _rdv
-              temp2 = _dv2.Count
+              _rdv = New DataView(_joinTable, _rkeyField & " = '" & _dv.Item(_idx)(_keyField) & "'" & _rcond, _rsort, DataViewRowState.CurrentRows)
+              _rcnt = _rdv.Count
           End If
 
           k = 0
-          Do While k = 0 And _ErrStatus = 0 Or k < temp2 And _ErrStatus = 1
+          Do While k = 0 And _ErrStatus = 0 Or k < _rcnt And _ErrStatus = 1
               _lastRow = _ret.NewRow
 
               For i = 0 To UBound(_fieldList, 1)
                   If _fieldList(i, 0) = _dv.Table.TableName Then
-                      _lastRow(_fieldList(i, 1)) = _dv.Item(temp)(_fieldList(i, 1))
+                      _lastRow(_fieldList(i, 1)) = _dv.Item(_idx)(_fieldList(i, 1))
                   ElseIf _fieldList(i, 0) = _joinTable.TableName Then
                       If _ErrStatus = 0 Then
                           If _dr Is Nothing Then
@@ -119,7 +116,7 @@ Module JoinTableProc
                               _lastRow(_fieldList(i, 1)) = _dr(_fieldList(i, 1))
                           End If
                       Else
-                          _lastRow(_fieldList(i, 1)) = _dv2.Item(k)(_fieldList(i, 1))
+                          _lastRow(_fieldList(i, 1)) = _rdv.Item(k)(_fieldList(i, 1))
                       End If
                   End If
               Next
